@@ -1,0 +1,114 @@
+using fp.Models;
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Web;
+using System.Web.Mvc;
+
+namespace fp.Controllers
+{
+    public class DiningRoomController : Controller
+    {
+        // GET: DiningRoom
+        public ActionResult Furniture()
+        {
+        
+
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
+
+
+            MyDatabaseEntities1 db = new MyDatabaseEntities1();
+             ViewBag.image=(db.Images.Where(s => s.Category == "DinningRoom" && s.Type=="Furniture")).ToList();
+            
+
+            return View();
+        }
+      
+
+        public ActionResult AddComment(Comment c)
+        {
+            MyDatabaseEntities1 db = new MyDatabaseEntities1();
+
+            int Id = (int)(Session["Id"]);
+            string ImageId = Request["Iid"];
+
+            string UserComment = Request["Comment"];
+
+
+            c.Iid = int.Parse(ImageId);
+            c.Uid = Id;
+            c.UComment = UserComment;
+            db.Comments.Add(c);
+            db.SaveChanges();
+
+
+
+            return Redirect("/Home/Index");
+        }
+
+
+
+        public ActionResult CommentsView()
+        {
+            MyDatabaseEntities1 db = new MyDatabaseEntities1();
+
+            return Redirect("/Project/Comments");
+
+
+        }
+        public ActionResult Interior()
+        {
+
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
+
+            MyDatabaseEntities1 db = new MyDatabaseEntities1();
+            ViewBag.image = (db.Images.Where(s => s.Category == "DinningRoom" && s.Type=="Interior")).ToList();
+            return View();
+        }
+
+        public ActionResult AddFavourite(Favoruite f)
+        {
+            MyDatabaseEntities1 db = new MyDatabaseEntities1();
+            int Id = (int)(Session["Id"]);
+            string ImageId = Request["Iid"];
+
+            f.iid = int.Parse(ImageId);
+            f.uid = Id;
+            db.Favoruites.Add(f);
+            db.SaveChanges();
+            return Redirect("/Home/Index");
+        }
+        public ActionResult Delete1(int Id)
+        {
+
+            MyDatabaseEntities1 db = new MyDatabaseEntities1();
+            Comment img = null;
+            try
+            {
+                img = db.Comments.First(it => it.Id == Id);
+                db.Comments.Remove(img);
+                db.SaveChanges();
+
+                return Redirect("/DiningRoom/Furniture");
+
+            }
+            catch
+            {
+                return View("Furniture", "DiningRoom");
+            }
+        }
+        public ActionResult WishList(Favoruite f)
+        {
+            MyDatabaseEntities1 db = new MyDatabaseEntities1();
+            int id = (int)(Session["Id"]);
+            ViewBag.images = (db.Favoruites.Where(x => x.uid == id)).ToList();
+            return View();
+        }
+    }
+}

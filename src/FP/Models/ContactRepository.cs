@@ -1,0 +1,8 @@
+namespace fp.Models
+{
+    using System.Web;
+    
+    public class ContactRepository
+    {
+    }
+}

@@ -1,0 +1,9 @@
+namespace fp.Models
+{
+    using System.Web;
+    public class ProjectRepository
+    {
+
+
+    }
+}
