@@ -85,8 +85,7 @@ Partial Class Denigmate
         Me.Label3.Name = "Label3"
         Me.Label3.Size = New System.Drawing.Size(1150, 24)
         Me.Label3.TabIndex = 6
-        Me.Label3.Text = "place it in the working directory named G:\graphics project\WindowsApplication1\fp\" & _
-    "fp\bin\Debug"
+        Me.Label3.Text = "place it in the working directory named " & System.Windows.Forms.Application.StartupPath
         '
         'Label5
         '

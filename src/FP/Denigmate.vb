@@ -8,7 +8,7 @@ Public Class Denigmate
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         ' Shell returns without waiting for the decoder. This path must match the folder that
         ' Label3 tells users about.
-        Shell("G:\graphics project\WindowsApplication1\fp\fp\bin\Debug\de-enigmate.exe")
+        Shell(System.IO.Path.Combine(Application.StartupPath, "de-enigmate.exe"))
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click

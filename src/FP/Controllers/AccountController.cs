@@ -40,6 +40,7 @@ namespace fp.Controllers
             {
                 Session["Id"] = u1.Id;
                 Session["Image"] = u1.image;
+                Session["Type"] = u1.Type;
                 return Redirect("/Admin/Index");
             }
             else
@@ -84,7 +85,7 @@ namespace fp.Controllers
                 for (int i = 0; i < Request.Files.Count; i++)
                 {
                     var file = Request.Files[i];
-                    file.SaveAs(Server.MapPath("~\\Files\\" + file.FileName));
+                    file.SaveAs(Server.MapPath("~/Files/" + file.FileName));
                     u.image = file.FileName;
                 }
                 repo.NewUser(u);

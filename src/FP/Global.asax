@@ -1,0 +1,1 @@
+<%@ Application Codebehind="Global.asax.cs" Inherits="fp.MvcApplication" Language="C#" %>

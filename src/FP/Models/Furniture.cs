@@ -1,0 +1,13 @@
+namespace fp.Models
+{
+    using System;
+
+    public class Furniture
+    {
+        public int Id { get; set; }
+        public string Name { get; set; }
+        public Nullable<int> ProjectId { get; set; }
+
+        public virtual Project Project { get; set; }
+    }
+}

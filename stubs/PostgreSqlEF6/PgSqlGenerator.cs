@@ -1,0 +1,222 @@
+// Writes the SQL of EF's command trees for PostgreSQL. Each relational step (scan, filter, project,
+// sort, limit, group) becomes its own sub-select named after the tree's variable; every value
+// but a number or a truth value goes to the command as a typed parameter.
+using System;
+using System.Collections.Generic;
+using System.Data.Entity.Core.Common.CommandTrees;
+using System.Data.Entity.Core.Metadata.Edm;
+using System.Globalization;
+using System.Linq;
+using Npgsql;
+using NpgsqlTypes;
+
+namespace PostgreSqlEF6
+{
+    internal sealed class PgSqlGenerator : DbExpressionVisitor<string>
+    {
+        private readonly NpgsqlCommand command;
+        private readonly Dictionary<string, string> groupVariables = new Dictionary<string, string>();
+
+        public PgSqlGenerator(NpgsqlCommand command)
+        {
+            this.command = command;
+        }
+
+        public void Generate(DbCommandTree tree)
+        {
+            foreach (var parameter in tree.Parameters)
+            {
+                command.Parameters.Add(new NpgsqlParameter(parameter.Key, DbType(parameter.Value)));
+            }
+            switch (tree)
+            {
+                case DbQueryCommandTree query:
+                    command.CommandText = query.Query.Accept(this);
+                    break;
+                case DbInsertCommandTree insert:
+                    var sets = insert.SetClauses.Cast<DbSetClause>().ToList();
+                    command.CommandText = $"INSERT INTO {Table(insert.Target)} ("
+                        + string.Join(", ", sets.Select(s => Column(s.Property)))
+                        + ") VALUES (" + string.Join(", ", sets.Select(s => s.Value.Accept(this))) + ")"
+                        + Returning(insert.Returning);
+                    break;
+                case DbUpdateCommandTree update:
+                    command.CommandText = $"UPDATE {Table(update.Target)} AS {Quote(update.Target.VariableName)} SET "
+                        + string.Join(", ", update.SetClauses.Cast<DbSetClause>().Select(s => Column(s.Property) + " = " + s.Value.Accept(this)))
+                        + " WHERE " + update.Predicate.Accept(this) + Returning(update.Returning);
+                    break;
+                case DbDeleteCommandTree delete:
+                    command.CommandText = $"DELETE FROM {Table(delete.Target)} AS {Quote(delete.Target.VariableName)} WHERE "
+                        + delete.Predicate.Accept(this);
+                    break;
+                default:
+                    throw new NotSupportedException(tree.GetType().Name);
+            }
+        }
+
+        private static string Quote(string name) => "\"" + name.Replace("\"", "\"\"") + "\"";
+
+        private static string Table(DbExpressionBinding target) => Table((DbScanExpression)target.Expression);
+
+        private static string Table(DbScanExpression scan) => Quote(scan.Target.Table ?? scan.Target.Name);
+
+        private static string Column(DbExpression property) => Quote(((DbPropertyExpression)property).Property.Name);
+
+        private string Returning(DbExpression returning)
+        {
+            if (returning == null) return "";
+            var row = (DbNewInstanceExpression)returning;
+            var names = ((RowType)row.ResultType.EdmType).Properties;
+            return " RETURNING " + string.Join(", ", row.Arguments.Select((a, i) => Column(a) + " AS " + Quote(names[i].Name)));
+        }
+
+        private static NpgsqlDbType DbType(TypeUsage type)
+        {
+            switch (((PrimitiveType)type.EdmType).PrimitiveTypeKind)
+            {
+                case PrimitiveTypeKind.Int32: return NpgsqlDbType.Integer;
+                case PrimitiveTypeKind.Int64: return NpgsqlDbType.Bigint;
+                case PrimitiveTypeKind.Int16: case PrimitiveTypeKind.Byte: case PrimitiveTypeKind.SByte: return NpgsqlDbType.Smallint;
+                case PrimitiveTypeKind.Boolean: return NpgsqlDbType.Boolean;
+                case PrimitiveTypeKind.DateTime: return NpgsqlDbType.Timestamp;
+                case PrimitiveTypeKind.Double: return NpgsqlDbType.Double;
+                case PrimitiveTypeKind.Single: return NpgsqlDbType.Real;
+                case PrimitiveTypeKind.Guid: return NpgsqlDbType.Uuid;
+                default: return NpgsqlDbType.Text;
+            }
+        }
+
+        // A relational input as a FROM item: a table as it is, anything else as a sub-select.
+        private string From(DbExpressionBinding binding) => From(binding.Expression) + " AS " + Quote(binding.VariableName);
+
+        private string From(DbExpression input) => input is DbScanExpression scan ? Table(scan) : "(" + input.Accept(this) + ")";
+
+        private string Columns(DbExpression projection)
+        {
+            if (projection is DbNewInstanceExpression row && row.ResultType.EdmType is RowType rowType)
+            {
+                return string.Join(", ", row.Arguments.Select((a, i) => a.Accept(this) + " AS " + Quote(rowType.Properties[i].Name)));
+            }
+            return projection.Accept(this) + " AS \"C1\"";
+        }
+
+        public override string Visit(DbScanExpression e) => "SELECT * FROM " + Table(e);
+
+        public override string Visit(DbFilterExpression e) => $"SELECT * FROM {From(e.Input)} WHERE {e.Predicate.Accept(this)}";
+
+        public override string Visit(DbProjectExpression e) => $"SELECT {Columns(e.Projection)} FROM {From(e.Input)}";
+
+        public override string Visit(DbSortExpression e) => $"SELECT * FROM {From(e.Input)} ORDER BY {OrderBy(e.SortOrder)}";
+
+        private string OrderBy(IEnumerable<DbSortClause> clauses) =>
+            string.Join(", ", clauses.Select(c => c.Expression.Accept(this) + (c.Ascending ? " ASC" : " DESC")));
+
+        public override string Visit(DbSkipExpression e) =>
+            $"SELECT * FROM {From(e.Input)} ORDER BY {OrderBy(e.SortOrder)} OFFSET {e.Count.Accept(this)}";
+
+        public override string Visit(DbLimitExpression e) => $"SELECT * FROM {From(e.Argument)} AS \"Limit\" LIMIT {e.Limit.Accept(this)}";
+
+        public override string Visit(DbGroupByExpression e)
+        {
+            groupVariables[e.Input.GroupVariableName] = e.Input.VariableName;
+            var names = ((RowType)((CollectionType)e.ResultType.EdmType).TypeUsage.EdmType).Properties;
+            var keys = e.Keys.Select(k => k.Accept(this)).ToList();
+            var columns = keys.Concat(e.Aggregates.Select(Aggregate)).Select((c, i) => c + " AS " + Quote(names[i].Name));
+            return $"SELECT {string.Join(", ", columns)} FROM {From(e.Input.Expression)} AS {Quote(e.Input.VariableName)}"
+                + (keys.Count > 0 ? " GROUP BY " + string.Join(", ", keys) : "");
+        }
+
+        private string Aggregate(DbAggregate aggregate)
+        {
+            var function = (DbFunctionAggregate)aggregate;
+            var name = function.Function.Name.ToLowerInvariant();
+            return (name == "bigcount" ? "count" : name) + "(" + (function.Distinct ? "DISTINCT " : "")
+                + string.Join(", ", function.Arguments.Select(a => a.Accept(this))) + ")"
+                + (name == "bigcount" ? "" : name == "count" ? "::int4" : "");
+        }
+
+        public override string Visit(DbElementExpression e) => "(" + e.Argument.Accept(this) + ")";
+
+        public override string Visit(DbIsEmptyExpression e) => "(NOT EXISTS (" + e.Argument.Accept(this) + "))";
+
+        public override string Visit(DbPropertyExpression e)
+        {
+            var variable = (DbVariableReferenceExpression)e.Instance;
+            return Quote(groupVariables.TryGetValue(variable.VariableName, out var name) ? name : variable.VariableName) + "." + Quote(e.Property.Name);
+        }
+
+        public override string Visit(DbVariableReferenceExpression e) => Quote(e.VariableName);
+
+        public override string Visit(DbParameterReferenceExpression e) => "@" + e.ParameterName;
+
+        public override string Visit(DbConstantExpression e)
+        {
+            switch (e.Value)
+            {
+                case bool b: return b ? "TRUE" : "FALSE";
+                case int _: case long _: case short _: case byte _: case double _:
+                    return Convert.ToString(e.Value, CultureInfo.InvariantCulture);
+            }
+            var parameter = new NpgsqlParameter("p" + command.Parameters.Count, DbType(e.ResultType)) { Value = e.Value };
+            command.Parameters.Add(parameter);
+            return "@" + parameter.ParameterName;
+        }
+
+        public override string Visit(DbNullExpression e) => "NULL";
+
+        public override string Visit(DbComparisonExpression e)
+        {
+            var op = e.ExpressionKind == DbExpressionKind.Equals ? "=" : e.ExpressionKind == DbExpressionKind.NotEquals ? "<>"
+                : e.ExpressionKind == DbExpressionKind.GreaterThan ? ">" : e.ExpressionKind == DbExpressionKind.GreaterThanOrEquals ? ">="
+                : e.ExpressionKind == DbExpressionKind.LessThan ? "<" : "<=";
+            return $"({e.Left.Accept(this)} {op} {e.Right.Accept(this)})";
+        }
+
+        public override string Visit(DbAndExpression e) => $"({e.Left.Accept(this)} AND {e.Right.Accept(this)})";
+
+        public override string Visit(DbOrExpression e) => $"({e.Left.Accept(this)} OR {e.Right.Accept(this)})";
+
+        public override string Visit(DbNotExpression e) => $"(NOT {e.Argument.Accept(this)})";
+
+        public override string Visit(DbIsNullExpression e) => $"({e.Argument.Accept(this)} IS NULL)";
+
+        public override string Visit(DbCaseExpression e) =>
+            "(CASE" + string.Concat(e.When.Select((w, i) => $" WHEN {w.Accept(this)} THEN {e.Then[i].Accept(this)}"))
+            + $" ELSE {e.Else.Accept(this)} END)";
+
+        public override string Visit(DbArithmeticExpression e)
+        {
+            if (e.ExpressionKind == DbExpressionKind.UnaryMinus) return "(-" + e.Arguments[0].Accept(this) + ")";
+            var op = e.ExpressionKind == DbExpressionKind.Plus ? "+" : e.ExpressionKind == DbExpressionKind.Minus ? "-"
+                : e.ExpressionKind == DbExpressionKind.Multiply ? "*" : e.ExpressionKind == DbExpressionKind.Divide ? "/" : "%";
+            return $"({e.Arguments[0].Accept(this)} {op} {e.Arguments[1].Accept(this)})";
+        }
+
+        public override string Visit(DbCastExpression e) =>
+            $"CAST({e.Argument.Accept(this)} AS {new PgProviderManifest().GetStoreType(e.ResultType).EdmType.Name})";
+
+        public override string Visit(DbLikeExpression e) => $"({e.Argument.Accept(this)} LIKE {e.Pattern.Accept(this)})";
+
+        public override string Visit(DbExpression e) => throw new NotSupportedException(e.ExpressionKind.ToString());
+
+        public override string Visit(DbNewInstanceExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbFunctionExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbLambdaExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbQuantifierExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbApplyExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbCrossJoinExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbJoinExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbDistinctExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbUnionAllExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbIntersectExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbExceptExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbTreatExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbIsOfExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbOfTypeExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbEntityRefExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbRefKeyExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbRefExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbDerefExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbRelationshipNavigationExpression e) => Visit((DbExpression)e);
+    }
+}

@@ -1,0 +1,9 @@
+#!/usr/bin/env bash
+# Builds every project and runs every test: the desktop program's under Xvfb, the sites' over HTTP
+# against the sites started the way start-sites.sh starts them (they keep running afterwards).
+set -e
+cd "$(dirname "$0")"
+dotnet build All.slnx -nologo -v q
+xvfb-run -a dotnet test tests/EnigmaMessenger.Tests --no-build
+./start-sites.sh --background
+dotnet test tests/Sites.Tests --no-build
