@@ -11,6 +11,7 @@ namespace PostgreSqlEF6
     {
         public static readonly PgProviderServices Instance = new PgProviderServices();
 
+
         protected override string GetDbProviderManifestToken(DbConnection connection) => "15";
 
         protected override DbProviderManifest GetDbProviderManifest(string manifestToken) => new PgProviderManifest();

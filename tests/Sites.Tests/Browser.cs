@@ -37,7 +37,12 @@ public class Browser
         foreach (var f in fields) content.Add(new StringContent(f.Value), f.Name);
         var part = new ByteArrayContent(file ?? Array.Empty<byte>());
         part.Headers.ContentType = new System.Net.Http.Headers.MediaTypeHeaderValue("application/octet-stream");
-        content.Add(part, fileField, fileName ?? "");
+        part.Headers.ContentDisposition = new System.Net.Http.Headers.ContentDispositionHeaderValue("form-data")
+        {
+            Name = "\"" + fileField + "\"",
+            FileName = "\"" + fileName + "\"",
+        };
+        content.Add(part);
         return Send(new HttpRequestMessage(HttpMethod.Post, path) { Content = content });
     }
 
@@ -47,6 +52,7 @@ public class Browser
         Page = response.Content.ReadAsStringAsync().Result;
         Path = response.RequestMessage.RequestUri.AbsolutePath;
         Status = (int)response.StatusCode;
+        if (Status >= 500) throw new HttpRequestException(Path + ": " + Regex.Match(Page, "exceptionMessage\">([^<]*)").Groups[1].Value);
         return Page;
     }
 
@@ -63,6 +69,7 @@ public class Browser
         connection.Open();
         using var command = new NpgsqlCommand(sql, connection);
         foreach (var v in values) command.Parameters.Add(new NpgsqlParameter { Value = v });
-        return command.ExecuteScalar();
+        var value = command.ExecuteScalar();
+        return value is DBNull ? null : value;
     }
 }

@@ -73,7 +73,7 @@ namespace fp.Controllers
             }
             catch
             {
-                return View("Furniture", "BathRoom");
+                return Redirect("/BathRoom/Furniture");
             }
         }
         public ActionResult WishList(Favoruite f)

@@ -86,7 +86,7 @@ namespace fp.Controllers
             }
             catch
             {
-                return View("Furniture", "BedRoom");
+                return Redirect("/BedRoom/Furniture");
             }
         }
 

@@ -100,7 +100,7 @@ namespace fp.Controllers
             }
             catch
             {
-                return View("Furniture", "DiningRoom");
+                return Redirect("/DiningRoom/Furniture");
             }
         }
         public ActionResult WishList(Favoruite f)

@@ -133,7 +133,7 @@ namespace fp.Controllers
             }
             catch
             {
-                return View("Furniture", "LivingRoom");
+                return Redirect("/LivingRoom/Furniture");
             }
         }
 

@@ -53,7 +53,7 @@ namespace FP.Controllers
         {
             AdminWeb awtemp = de.AdminWebs.First();
             awtemp.ABOUT = UpdatedAbout;
-            de.Entry(awtemp).State = System.Data.EntityState.Modified;
+            de.Entry(awtemp).State = System.Data.Entity.EntityState.Modified;
             de.SaveChanges();
 
             return Redirect("/Admin/About");
@@ -70,7 +70,7 @@ namespace FP.Controllers
             for (int i = 0; i < Request.Files.Count; i++)
             {
                 var FileFetched = Request.Files[i];
-                FileFetched.SaveAs(Server.MapPath("\\Content\\Images\\1a.jpg"));
+                FileFetched.SaveAs(Server.MapPath("/Content/Images/1a.jpg"));
             }
             //Finish of getting the file...
 
@@ -104,7 +104,7 @@ namespace FP.Controllers
             for (int i = 0; i < Request.Files.Count; i++)
             {
                 var FileFetched = Request.Files[i];
-                FileFetched.SaveAs(Server.MapPath("\\Content\\Images\\fk.png"));
+                FileFetched.SaveAs(Server.MapPath("/Content/Images/fk.png"));
             }
             //Finish of Step-1
 

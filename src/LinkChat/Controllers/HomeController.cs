@@ -143,8 +143,8 @@ namespace FP.Controllers
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
             User obj = dbObj.Users.ToList().Last();
             int id = ++obj.UID;
-            String source= "~\\Content\\Images\\fk.png";
-            String dest = "~\\Content\\Images\\DPs\\"+id.ToString()+".jpg";
+            String source= "~/Content/Images/fk.png";
+            String dest = "~/Content/Images/DPs/"+id.ToString()+".jpg";
             System.IO.File.Copy(Server.MapPath(source), Server.MapPath(dest), true);
         }
     }

@@ -73,7 +73,7 @@ namespace FP.Controllers
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
             dbObj.Commentas.Add(obj);
             dbObj.SaveChanges();
-            return Redirect("/user/Index");
+            return Redirect("/User/Index");
         }
         public ActionResult EditProfile()
         {
@@ -256,7 +256,7 @@ namespace FP.Controllers
                 {
                     pid = (++dbObj.ProfileDatas.ToList().Last().PID);
                 }
-                Databaseurl = "\\Content\\Images\\POSTS\\" + pid.ToString() + ".jpg";
+                Databaseurl = "/Content/Images/POSTS/" + pid.ToString() + ".jpg";
                 for (int i = 0; i < Request.Files.Count; i++)
                 {
                     var file = Request.Files[i];
@@ -463,9 +463,9 @@ namespace FP.Controllers
                     }
                     else
                     {
-                        cid = (++dbObj.Conversations.ToList().Last().ConversationID);
+                        cid = dbObj.Conversations.ToList().Last().ConversationID + 1;
                     }
-                obj.ConvoImage = "\\Content\\Images\\Convo\\" + cid.ToString() + ".jpg";
+                obj.ConvoImage = "/Content/Images/Convo/" + cid.ToString() + ".jpg";
                 for (int i = 0; i < Request.Files.Count; i++)
                 {
                     var file = Request.Files[i];
@@ -476,6 +476,8 @@ namespace FP.Controllers
                
            
             dbObj.Conversations.Add(obj);
+            dbObj.SaveChanges();
+            dbObj.ConvoLinks.Add(new ConvoLink { ConvoID = obj.ConversationID, UserID = obj.OwnerID });
             dbObj.SaveChanges();
             return Redirect("/User/Conversation");
         }
@@ -571,13 +573,13 @@ namespace FP.Controllers
             if (Request.Files[0].ContentLength != 0 && !Request.Files[0].ToString().Equals(""))
             {
                 LinkChatDbEntities dbObj = new LinkChatDbEntities();
-                if (dbObj.ProfileDatas.Count() != 0)
+                if (dbObj.CMessages.Count() != 0)
                 {
                     dbObj.CMessages.ToList().Last().CMID += 1;
 
                 }
 
-                Databaseurl = "\\Content\\Images\\CMsgPic\\" + ConvoID +".jpg";
+                Databaseurl = "/Content/Images/CMsgPic/" + ConvoID +".jpg";
                 for (int i = 0; i < Request.Files.Count; i++)
                 {
                     var file = Request.Files[i];
@@ -685,7 +687,7 @@ namespace FP.Controllers
             catch (Exception e) { }
             if (u == null)
             {
-                return View("/User/NotFoundError");
+                return View("NotFoundError");
             }
             User LoggedInUser = getActiveUser();
             List<ProfileData> GetAllPosts = new List<ProfileData>();
@@ -803,7 +805,7 @@ namespace FP.Controllers
         public ActionResult SaveInDP()
         {
             User LoggedInUser = getActiveUser();
-            string Databaseurl = "\\Content\\Images\\DPs\\" + LoggedInUser.UID.ToString() + ".jpg";
+            string Databaseurl = "/Content/Images/DPs/" + LoggedInUser.UID.ToString() + ".jpg";
 
             for (int i = 0; i < Request.Files.Count; i++)
             {
@@ -827,7 +829,7 @@ namespace FP.Controllers
         public ActionResult SaveInDPCover()
         {
             User LoggedInUser = getActiveUser();
-            string Databaseurl = "\\Content\\Images\\Cover\\" + LoggedInUser.UID.ToString() + ".jpg";
+            string Databaseurl = "/Content/Images/Cover/" + LoggedInUser.UID.ToString() + ".jpg";
 
             for (int i = 0; i < Request.Files.Count; i++)
             {
@@ -855,7 +857,7 @@ namespace FP.Controllers
         {
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
             int id = (++dbObj.Messages.ToList().Last().MID);
-            string Databaseurl = "\\Content\\Images\\MessagePic\\" + id.ToString() + ".jpg";
+            string Databaseurl = "/Content/Images/MessagePic/" + id.ToString() + ".jpg";
             for (int i = 0; i < Request.Files.Count; i++)
             {
                 var file = Request.Files[i];
