@@ -1,5 +1,5 @@
 // Writes the SQL of EF's command trees for PostgreSQL. Each relational step (scan, filter, project,
-// sort, limit, group) becomes its own sub-select named after the tree's variable; every value
+// limit, group) becomes its own sub-select named after the tree's variable; every value
 // but a number or a truth value goes to the command as a typed parameter.
 using System;
 using System.Collections.Generic;
@@ -106,14 +106,6 @@ namespace PostgreSqlEF6
 
         public override string Visit(DbProjectExpression e) => $"SELECT {Columns(e.Projection)} FROM {From(e.Input)}";
 
-        public override string Visit(DbSortExpression e) => $"SELECT * FROM {From(e.Input)} ORDER BY {OrderBy(e.SortOrder)}";
-
-        private string OrderBy(IEnumerable<DbSortClause> clauses) =>
-            string.Join(", ", clauses.Select(c => c.Expression.Accept(this) + (c.Ascending ? " ASC" : " DESC")));
-
-        public override string Visit(DbSkipExpression e) =>
-            $"SELECT * FROM {From(e.Input)} ORDER BY {OrderBy(e.SortOrder)} OFFSET {e.Count.Accept(this)}";
-
         public override string Visit(DbLimitExpression e) => $"SELECT * FROM {From(e.Argument)} AS \"Limit\" LIMIT {e.Limit.Accept(this)}";
 
         public override string Visit(DbGroupByExpression e)
@@ -135,17 +127,11 @@ namespace PostgreSqlEF6
                 + (name == "bigcount" ? "" : name == "count" ? "::int4" : "");
         }
 
-        public override string Visit(DbElementExpression e) => "(" + e.Argument.Accept(this) + ")";
-
-        public override string Visit(DbIsEmptyExpression e) => "(NOT EXISTS (" + e.Argument.Accept(this) + "))";
-
         public override string Visit(DbPropertyExpression e)
         {
             var variable = (DbVariableReferenceExpression)e.Instance;
             return Quote(groupVariables.TryGetValue(variable.VariableName, out var name) ? name : variable.VariableName) + "." + Quote(e.Property.Name);
         }
-
-        public override string Visit(DbVariableReferenceExpression e) => Quote(e.VariableName);
 
         public override string Visit(DbParameterReferenceExpression e) => "@" + e.ParameterName;
 
@@ -176,29 +162,20 @@ namespace PostgreSqlEF6
 
         public override string Visit(DbOrExpression e) => $"({e.Left.Accept(this)} OR {e.Right.Accept(this)})";
 
-        public override string Visit(DbNotExpression e) => $"(NOT {e.Argument.Accept(this)})";
-
         public override string Visit(DbIsNullExpression e) => $"({e.Argument.Accept(this)} IS NULL)";
-
-        public override string Visit(DbCaseExpression e) =>
-            "(CASE" + string.Concat(e.When.Select((w, i) => $" WHEN {w.Accept(this)} THEN {e.Then[i].Accept(this)}"))
-            + $" ELSE {e.Else.Accept(this)} END)";
-
-        public override string Visit(DbArithmeticExpression e)
-        {
-            if (e.ExpressionKind == DbExpressionKind.UnaryMinus) return "(-" + e.Arguments[0].Accept(this) + ")";
-            var op = e.ExpressionKind == DbExpressionKind.Plus ? "+" : e.ExpressionKind == DbExpressionKind.Minus ? "-"
-                : e.ExpressionKind == DbExpressionKind.Multiply ? "*" : e.ExpressionKind == DbExpressionKind.Divide ? "/" : "%";
-            return $"({e.Arguments[0].Accept(this)} {op} {e.Arguments[1].Accept(this)})";
-        }
-
-        public override string Visit(DbCastExpression e) =>
-            $"CAST({e.Argument.Accept(this)} AS {new PgProviderManifest().GetStoreType(e.ResultType).EdmType.Name})";
-
-        public override string Visit(DbLikeExpression e) => $"({e.Argument.Accept(this)} LIKE {e.Pattern.Accept(this)})";
 
         public override string Visit(DbExpression e) => throw new NotSupportedException(e.ExpressionKind.ToString());
 
+        public override string Visit(DbSortExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbSkipExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbElementExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbIsEmptyExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbVariableReferenceExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbNotExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbCaseExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbArithmeticExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbCastExpression e) => Visit((DbExpression)e);
+        public override string Visit(DbLikeExpression e) => Visit((DbExpression)e);
         public override string Visit(DbNewInstanceExpression e) => Visit((DbExpression)e);
         public override string Visit(DbFunctionExpression e) => Visit((DbExpression)e);
         public override string Visit(DbLambdaExpression e) => Visit((DbExpression)e);
