@@ -1,4 +1,4 @@
-// The store types of the PostgreSQL stand-in provider and how they map to EF's types.
+// The store types of the PostgreSQL stand-in provider that the two schemas use, and how they map to EF's types.
 using System;
 using System.Data.Entity.Core;
 using System.Data.Entity.Core.Common;
@@ -13,9 +13,7 @@ namespace PostgreSqlEF6
     {
         private static readonly (string Store, PrimitiveTypeKind Kind)[] Types =
         {
-            ("int4", PrimitiveTypeKind.Int32), ("int8", PrimitiveTypeKind.Int64), ("int2", PrimitiveTypeKind.Int16),
-            ("bool", PrimitiveTypeKind.Boolean), ("text", PrimitiveTypeKind.String), ("timestamp", PrimitiveTypeKind.DateTime),
-            ("float8", PrimitiveTypeKind.Double), ("float4", PrimitiveTypeKind.Single), ("uuid", PrimitiveTypeKind.Guid),
+            ("int4", PrimitiveTypeKind.Int32), ("text", PrimitiveTypeKind.String), ("timestamp", PrimitiveTypeKind.DateTime),
         };
 
         public PgProviderManifest() : base(XmlReader.Create(new StringReader(
@@ -39,7 +37,6 @@ namespace PostgreSqlEF6
         public override TypeUsage GetStoreType(TypeUsage edmType)
         {
             var kind = ((PrimitiveType)edmType.EdmType).PrimitiveTypeKind;
-            if (kind == PrimitiveTypeKind.Byte || kind == PrimitiveTypeKind.SByte) kind = PrimitiveTypeKind.Int16;
             var store = Types.FirstOrDefault(t => t.Kind == kind).Store
                 ?? throw new NotSupportedException("No PostgreSQL type for " + kind);
             return TypeUsage.CreateDefaultTypeUsage(StoreTypeNameToStorePrimitiveType[store]);

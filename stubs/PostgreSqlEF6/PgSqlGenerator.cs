@@ -1,8 +1,9 @@
 // Writes the SQL of EF's command trees for PostgreSQL. Each relational step (scan, filter, project,
 // limit, group) becomes its own sub-select named after the tree's variable; every value
-// but a number or a truth value goes to the command as a typed parameter.
+// but a whole number goes to the command as a typed parameter. A table is read in the order of its
+// primary key, as SQL Server reads it through its clustered key: the controllers take the rows of a
+// query with no ordering of its own in that order (Last() as the newest row, Reverse() for newest first).
 using System;
-using System.Collections.Generic;
 using System.Data.Entity.Core.Common.CommandTrees;
 using System.Data.Entity.Core.Metadata.Edm;
 using System.Globalization;
@@ -15,7 +16,6 @@ namespace PostgreSqlEF6
     internal sealed class PgSqlGenerator : DbExpressionVisitor<string>
     {
         private readonly NpgsqlCommand command;
-        private readonly Dictionary<string, string> groupVariables = new Dictionary<string, string>();
 
         public PgSqlGenerator(NpgsqlCommand command)
         {
@@ -75,32 +75,25 @@ namespace PostgreSqlEF6
             switch (((PrimitiveType)type.EdmType).PrimitiveTypeKind)
             {
                 case PrimitiveTypeKind.Int32: return NpgsqlDbType.Integer;
-                case PrimitiveTypeKind.Int64: return NpgsqlDbType.Bigint;
-                case PrimitiveTypeKind.Int16: case PrimitiveTypeKind.Byte: case PrimitiveTypeKind.SByte: return NpgsqlDbType.Smallint;
-                case PrimitiveTypeKind.Boolean: return NpgsqlDbType.Boolean;
                 case PrimitiveTypeKind.DateTime: return NpgsqlDbType.Timestamp;
-                case PrimitiveTypeKind.Double: return NpgsqlDbType.Double;
-                case PrimitiveTypeKind.Single: return NpgsqlDbType.Real;
-                case PrimitiveTypeKind.Guid: return NpgsqlDbType.Uuid;
                 default: return NpgsqlDbType.Text;
             }
         }
 
-        // A relational input as a FROM item: a table as it is, anything else as a sub-select.
+        // A relational input as a FROM item: a sub-select, a table's too, so that it keeps its key order.
         private string From(DbExpressionBinding binding) => From(binding.Expression) + " AS " + Quote(binding.VariableName);
 
-        private string From(DbExpression input) => input is DbScanExpression scan ? Table(scan) : "(" + input.Accept(this) + ")";
+        private string From(DbExpression input) => "(" + input.Accept(this) + ")";
 
         private string Columns(DbExpression projection)
         {
-            if (projection is DbNewInstanceExpression row && row.ResultType.EdmType is RowType rowType)
-            {
-                return string.Join(", ", row.Arguments.Select((a, i) => a.Accept(this) + " AS " + Quote(rowType.Properties[i].Name)));
-            }
-            return projection.Accept(this) + " AS \"C1\"";
+            var row = (DbNewInstanceExpression)projection;
+            var names = ((RowType)row.ResultType.EdmType).Properties;
+            return string.Join(", ", row.Arguments.Select((a, i) => a.Accept(this) + " AS " + Quote(names[i].Name)));
         }
 
-        public override string Visit(DbScanExpression e) => "SELECT * FROM " + Table(e);
+        public override string Visit(DbScanExpression e) =>
+            "SELECT * FROM " + Table(e) + " ORDER BY " + string.Join(", ", e.Target.ElementType.KeyMembers.Select(k => Quote(k.Name)));
 
         public override string Visit(DbFilterExpression e) => $"SELECT * FROM {From(e.Input)} WHERE {e.Predicate.Accept(this)}";
 
@@ -108,41 +101,23 @@ namespace PostgreSqlEF6
 
         public override string Visit(DbLimitExpression e) => $"SELECT * FROM {From(e.Argument)} AS \"Limit\" LIMIT {e.Limit.Accept(this)}";
 
+        // Count() is the one aggregate here: a group with no keys, whose count (int8 in PostgreSQL) EF reads as int4.
         public override string Visit(DbGroupByExpression e)
         {
-            groupVariables[e.Input.GroupVariableName] = e.Input.VariableName;
             var names = ((RowType)((CollectionType)e.ResultType.EdmType).TypeUsage.EdmType).Properties;
-            var keys = e.Keys.Select(k => k.Accept(this)).ToList();
-            var columns = keys.Concat(e.Aggregates.Select(Aggregate)).Select((c, i) => c + " AS " + Quote(names[i].Name));
-            return $"SELECT {string.Join(", ", columns)} FROM {From(e.Input.Expression)} AS {Quote(e.Input.VariableName)}"
-                + (keys.Count > 0 ? " GROUP BY " + string.Join(", ", keys) : "");
+            var counts = e.Aggregates.Cast<DbFunctionAggregate>().Select((a, i) =>
+                "count(" + string.Join(", ", a.Arguments.Select(x => x.Accept(this))) + ")::int4 AS " + Quote(names[i].Name));
+            return $"SELECT {string.Join(", ", counts)} FROM {From(e.Input.Expression)} AS {Quote(e.Input.VariableName)}";
         }
 
-        private string Aggregate(DbAggregate aggregate)
-        {
-            var function = (DbFunctionAggregate)aggregate;
-            var name = function.Function.Name.ToLowerInvariant();
-            return (name == "bigcount" ? "count" : name) + "(" + (function.Distinct ? "DISTINCT " : "")
-                + string.Join(", ", function.Arguments.Select(a => a.Accept(this))) + ")"
-                + (name == "bigcount" ? "" : name == "count" ? "::int4" : "");
-        }
-
-        public override string Visit(DbPropertyExpression e)
-        {
-            var variable = (DbVariableReferenceExpression)e.Instance;
-            return Quote(groupVariables.TryGetValue(variable.VariableName, out var name) ? name : variable.VariableName) + "." + Quote(e.Property.Name);
-        }
+        public override string Visit(DbPropertyExpression e) =>
+            Quote(((DbVariableReferenceExpression)e.Instance).VariableName) + "." + Quote(e.Property.Name);
 
         public override string Visit(DbParameterReferenceExpression e) => "@" + e.ParameterName;
 
         public override string Visit(DbConstantExpression e)
         {
-            switch (e.Value)
-            {
-                case bool b: return b ? "TRUE" : "FALSE";
-                case int _: case long _: case short _: case byte _: case double _:
-                    return Convert.ToString(e.Value, CultureInfo.InvariantCulture);
-            }
+            if (e.Value is int number) return number.ToString(CultureInfo.InvariantCulture);
             var parameter = new NpgsqlParameter("p" + command.Parameters.Count, DbType(e.ResultType)) { Value = e.Value };
             command.Parameters.Add(parameter);
             return "@" + parameter.ParameterName;

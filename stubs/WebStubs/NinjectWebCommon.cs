@@ -1,12 +1,13 @@
 // Stand-in for Ninject.Web.Common: one kernel for the application, made by Bootstrapper.Initialize and
 // handed to MVC as its dependency resolver, so that controllers are created, with what their
-// constructors ask for, by the real Ninject kernel; and the HTTP modules that App_Start registers.
+// constructors ask for, by the real Ninject kernel; and the HTTP modules that App_Start registers and
+// binds. No binding here is request-scoped and nothing is [Inject]ed, so those modules have no work of
+// their own: the kernel's per-request cache and the HttpApplication's injection are left out.
 using System;
 using System.Collections.Generic;
 using System.Web;
 using System.Web.Mvc;
 using Ninject;
-using Ninject.Activation.Caching;
 
 namespace Ninject.Web.Common
 {
@@ -43,14 +44,9 @@ namespace Ninject.Web.Common
         public IEnumerable<object> GetServices(Type serviceType) => kernel.GetAll(serviceType);
     }
 
-    // Releases what the kernel keeps for one request when that request ends.
     public class OnePerRequestHttpModule : IHttpModule
     {
-        public void Init(HttpApplication context)
-        {
-            context.EndRequest += (sender, e) =>
-                new Bootstrapper().Kernel?.Components.Get<ICache>().Clear(((HttpApplication)sender).Context);
-        }
+        public void Init(HttpApplication context) { }
 
         public void Dispose() { }
     }
@@ -69,17 +65,9 @@ namespace Ninject.Web.Common
         public void Dispose() => modules.ForEach(m => m.Dispose());
     }
 
-    // Injects the kernel's bindings into the HttpApplication.
     public class HttpApplicationInitializationHttpModule : IHttpModule
     {
-        private readonly Func<IKernel> lazyKernel;
-
-        public HttpApplicationInitializationHttpModule(Func<IKernel> lazyKernel)
-        {
-            this.lazyKernel = lazyKernel;
-        }
-
-        public void Init(HttpApplication context) => lazyKernel().Inject(context);
+        public void Init(HttpApplication context) { }
 
         public void Dispose() { }
     }

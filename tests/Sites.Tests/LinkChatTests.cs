@@ -61,7 +61,9 @@ public class LinkChatTests
     [Fact]
     public void SaveAPicAgainstThisUserCopiesTheDefaultPictureForTheNextUser()
     {
+        var earlier = NewUser(out _, out _);
         NewUser(out var uid, out _);
+        earlier.PostFile("/User/SaveInDP", "picture", "me.jpg", Picture);
         var next = Path.Combine(Images, "DPs", (uid + 1) + ".jpg");
         File.Delete(next);
         new Browser(8081).Get("/Home/saveAPicAgainstThisUser");
@@ -175,8 +177,16 @@ public class LinkChatTests
         Assert.Contains($"src=\"{image}\"", sender.Page);
         Assert.Equal(Picture, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + image));
         Assert.Null(Db("SELECT \"Seen\" FROM \"Messages\" WHERE \"Statement\" = $1", text));
+        // another chat's picture comes next, then reading the chat marks the earlier picture seen (an UPDATE)
+        NewUser(out _, out _).PostFile("/User/SaveMessagePicInDP", "picture", "o.jpg", new byte[] { 3 }, ("ReceiverID", s.ToString()));
+        var other = (string)Db("SELECT \"MsgImage\" FROM \"Messages\" WHERE \"ReceiverID\" = $1 AND \"MsgImage\" <> $2", s, "NO");
         Assert.Contains(text, receiver.Get("/User/LoadChatWithSpecificLink/" + s));
         Assert.Equal("YES", Db("SELECT \"Seen\" FROM \"Messages\" WHERE \"MsgImage\" = $1", image));
+        receiver.PostFile("/User/SaveMessagePicInDP", "picture", "r.jpg", new byte[] { 4 }, ("ReceiverID", s.ToString()));
+        var reply = (string)Db("SELECT \"MsgImage\" FROM \"Messages\" WHERE \"SenderID\" = $1", r);
+        Assert.Equal(new byte[] { 3 }, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + other));
+        Assert.Equal(new byte[] { 4 }, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + reply));
+        Assert.True(receiver.Page.IndexOf(text) < receiver.Page.IndexOf(image) && receiver.Page.IndexOf(image) < receiver.Page.IndexOf(reply));
     }
 
     [Fact]
