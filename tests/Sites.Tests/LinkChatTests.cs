@@ -299,7 +299,7 @@ public class LinkChatTests
         Assert.DoesNotContain($"/Admin/RemoveUserFromInDB/{uid}\"", admin.Page);
         foreach (var table in new[] { "\"Users\" WHERE \"UID\"", "\"Links\" WHERE \"LinkOf\" = $1 OR \"LinkWith\"",
             "\"Messages\" WHERE \"SenderID\" = $1 OR \"ReceiverID\"", "\"ProfileDatas\" WHERE \"UserID\"",
-            "\"Commentas\" WHERE \"UserID\"", "\"Conversations\" WHERE \"OwnerID\"" })
+            "\"Commentas\" WHERE \"UserID\"", "\"Conversations\" WHERE \"OwnerID\"", "\"ConvoLinks\" WHERE \"UserID\"" })
         {
             Assert.Equal(0L, Db($"SELECT count(*) FROM {table} = $1", uid));
         }

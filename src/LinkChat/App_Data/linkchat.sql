@@ -13,7 +13,6 @@ CREATE TABLE "Commentas" ("ID" serial PRIMARY KEY, "PID" int4 NOT NULL, "Stateme
     "UserName" text, "CTime" timestamp NOT NULL);
 CREATE TABLE "Conversations" ("ConversationID" serial PRIMARY KEY, "OwnerID" int4 NOT NULL, "ConvoName" text, "ConvoImage" text);
 CREATE TABLE "ConvoLinks" ("ID" serial PRIMARY KEY, "ConvoID" int4 NOT NULL, "UserID" int4 NOT NULL);
-CREATE TABLE "ConversationUsers" ("ID" serial PRIMARY KEY, "UserID" int4 NOT NULL);
 CREATE TABLE "CMessages" ("CMID" serial PRIMARY KEY, "ConvoID" int4 NOT NULL, "SenderID" int4 NOT NULL, "SenderName" text,
     "MessageTime" timestamp NOT NULL, "Statement" text, "MsgImage" text);
 INSERT INTO "AdminWebs" ("ABOUT", "EMAIL", "LOGO", "PASSWORD", "THEME")

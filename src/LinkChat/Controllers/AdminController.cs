@@ -241,7 +241,7 @@ namespace FP.Controllers
                 de.Users.Remove(temp);
                 List<Link> ls1 = new List<Link>();
                 List<Message> ls2 = new List<Message>();
-                List<ConversationUser> ls3 = new List<ConversationUser>();
+                List<ConvoLink> ls3 = new List<ConvoLink>();
                 List<Commenta> ls4 = new List<Models.Commenta>();
                 List<ProfileData> ls5 = new List<ProfileData>();
                 List<RandChatLink> ls6 = new List<RandChatLink>();
@@ -282,12 +282,12 @@ namespace FP.Controllers
                 catch (Exception e) { }
                 try
                 {
-                    ls3 = de.ConversationUsers.Where(cu => cu.UserID == id).ToList();
+                    ls3 = de.ConvoLinks.Where(cu => cu.UserID == id).ToList();
                     if (ls3 != null)
                     {
                         foreach (var item in ls3)
                         {
-                            de.ConversationUsers.Remove(item);
+                            de.ConvoLinks.Remove(item);
                             de.SaveChanges();
                         }
                     }

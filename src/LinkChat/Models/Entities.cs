@@ -78,12 +78,6 @@ namespace FP.Models
         public int UserID { get; set; }
     }
 
-    public class ConversationUser
-    {
-        public int ID { get; set; }
-        public int UserID { get; set; }
-    }
-
     public class CMessage
     {
         public int CMID { get; set; }

@@ -21,7 +21,6 @@ namespace FP.Models
         public virtual DbSet<AdminWeb> AdminWebs { get; set; }
         public virtual DbSet<Link> Links { get; set; }
         public virtual DbSet<Message> Messages { get; set; }
-        public virtual DbSet<ConversationUser> ConversationUsers { get; set; }
         public virtual DbSet<Commenta> Commentas { get; set; }
         public virtual DbSet<ProfileData> ProfileDatas { get; set; }
         public virtual DbSet<RandChatLink> RandChatLinks { get; set; }
