@@ -11,8 +11,7 @@ for p in mono-complete mono-fastcgi-server4 nginx-light libmono-microsoft-web-in
 done
 [ -z "$need" ] || { apt-get update -q && DEBIAN_FRONTEND=noninteractive apt-get install -y -q $need; }
 
-sites="FP:fp:9001:8080"
-[ -f "$root/src/LinkChat/LinkChat.csproj" ] && sites="$sites LinkChat:linkchat:9002:8081"
+sites="FP:fp:9001:8080 LinkChat:linkchat:9002:8081"
 for site in $sites; do
   IFS=: read -r dir db fcgi http <<<"$site"
   dotnet build "$root/src/$dir" -nologo -v q

@@ -1,4 +1,3 @@
-Imports System.IO
 ' Tests the desktop program through its real forms.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class FormsTests

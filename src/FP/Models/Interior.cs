@@ -7,7 +7,5 @@ namespace fp.Models
         public int Id { get; set; }
         public string Name { get; set; }
         public Nullable<int> ProjectId { get; set; }
-
-        public virtual Project Project { get; set; }
     }
 }
