@@ -1,8 +1,9 @@
 // Stand-in for Ninject.Web.Common: one kernel for the application, made by Bootstrapper.Initialize and
 // handed to MVC as its dependency resolver, so that controllers are created, with what their
 // constructors ask for, by the real Ninject kernel; and the HTTP modules that App_Start registers and
-// binds. No binding here is request-scoped and nothing is [Inject]ed, so those modules have no work of
-// their own: the kernel's per-request cache and the HttpApplication's injection are left out.
+// binds. No binding here is request-scoped and nothing is [Inject]ed, so those modules have no work:
+// the kernel's per-request cache, the HttpApplication's injection and the start of the bound modules
+// are left out.
 using System;
 using System.Collections.Generic;
 using System.Web;
@@ -51,18 +52,11 @@ namespace Ninject.Web.Common
         public void Dispose() { }
     }
 
-    // Initializes every IHttpModule that the kernel binds.
     public class NinjectHttpModule : IHttpModule
     {
-        private readonly List<IHttpModule> modules = new List<IHttpModule>();
+        public void Init(HttpApplication context) { }
 
-        public void Init(HttpApplication context)
-        {
-            modules.AddRange(new Bootstrapper().Kernel.GetAll<IHttpModule>());
-            modules.ForEach(m => m.Init(context));
-        }
-
-        public void Dispose() => modules.ForEach(m => m.Dispose());
+        public void Dispose() { }
     }
 
     public class HttpApplicationInitializationHttpModule : IHttpModule
