@@ -6,7 +6,11 @@ namespace Sites.Tests;
 public class LinkChatTests
 {
     private static readonly byte[] Picture = { 0xFF, 0xD8, 0xFF, 0xD9 };
-    private static readonly string Images = Path.Combine(Browser.Root, "src/LinkChat/Content/Images");
+    private static readonly string Site = Path.Combine(Browser.Root, "src/LinkChat");
+    private static readonly string Images = Path.Combine(Site, "Content/Images");
+
+    // The file that a path the site stored (/Content/Images/...) names.
+    private static byte[] Saved(string path) => File.ReadAllBytes(Site + path);
 
     private static object Db(string sql, params object[] values) => Browser.Scalar("linkchat", sql, values);
 
@@ -83,7 +87,7 @@ public class LinkChatTests
         Post(author, a, "private" + tag, "Private");
         var pid = (int)Db("SELECT \"PID\" FROM \"ProfileDatas\" WHERE \"Subject\" = $1", "public" + tag);
         var image = (string)Db("SELECT \"Image\" FROM \"ProfileDatas\" WHERE \"PID\" = $1", pid);
-        Assert.Equal(Picture, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + image));
+        Assert.Equal(Picture, Saved(image));
         Assert.Contains($"src=\"{image}\"", author.Get("/User/profile"));
         Assert.True(author.Page.IndexOf("private" + tag) < author.Page.IndexOf("public" + tag));
         friend.Get("/User/AddLinkInDB/" + a);
@@ -175,7 +179,7 @@ public class LinkChatTests
         sender.PostFile("/User/SaveMessagePicInDP", "picture", "m.jpg", Picture, ("ReceiverID", r.ToString()));
         var image = (string)Db("SELECT \"MsgImage\" FROM \"Messages\" WHERE \"SenderID\" = $1 AND \"MsgImage\" <> $2", s, "NO");
         Assert.Contains($"src=\"{image}\"", sender.Page);
-        Assert.Equal(Picture, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + image));
+        Assert.Equal(Picture, Saved(image));
         Assert.Null(Db("SELECT \"Seen\" FROM \"Messages\" WHERE \"Statement\" = $1", text));
         // another chat's picture comes next, then reading the chat marks the earlier picture seen (an UPDATE)
         NewUser(out _, out _).PostFile("/User/SaveMessagePicInDP", "picture", "o.jpg", new byte[] { 3 }, ("ReceiverID", s.ToString()));
@@ -184,8 +188,8 @@ public class LinkChatTests
         Assert.Equal("YES", Db("SELECT \"Seen\" FROM \"Messages\" WHERE \"MsgImage\" = $1", image));
         receiver.PostFile("/User/SaveMessagePicInDP", "picture", "r.jpg", new byte[] { 4 }, ("ReceiverID", s.ToString()));
         var reply = (string)Db("SELECT \"MsgImage\" FROM \"Messages\" WHERE \"SenderID\" = $1", r);
-        Assert.Equal(new byte[] { 3 }, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + other));
-        Assert.Equal(new byte[] { 4 }, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + reply));
+        Assert.Equal(new byte[] { 3 }, Saved(other));
+        Assert.Equal(new byte[] { 4 }, Saved(reply));
         Assert.True(receiver.Page.IndexOf(text) < receiver.Page.IndexOf(image) && receiver.Page.IndexOf(image) < receiver.Page.IndexOf(reply));
     }
 
@@ -211,7 +215,7 @@ public class LinkChatTests
         var id = (int)Db("SELECT \"ConversationID\" FROM \"Conversations\" WHERE \"ConvoName\" = $1", name);
         var image = (string)Db("SELECT \"ConvoImage\" FROM \"Conversations\" WHERE \"ConvoName\" = $1", name);
         Assert.Contains($"src=\"{image}\"", owner.Page);
-        Assert.Equal(Picture, File.ReadAllBytes(Browser.Root + "/src/LinkChat" + image));
+        Assert.Equal(Picture, Saved(image));
         owner.Post($"/User/AddMemberToConvo/{id}", ("frndEmail", memberEmail));
         Assert.Contains("has Been Added", owner.Page);
         owner.Post($"/User/AddMemberToConvo/{id}", ("frndEmail", memberEmail));
