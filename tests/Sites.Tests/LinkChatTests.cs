@@ -206,8 +206,8 @@ public class LinkChatTests
     [Fact]
     public void AConversationIsCreatedJoinedWrittenInAndLeft()
     {
-        var owner = NewUser(out _, out _);
-        var member = NewUser(out _, out var memberEmail);
+        var owner = NewUser(out var o, out _);
+        var member = NewUser(out var m, out var memberEmail);
         var name = Browser.Unique("talk");
         owner.PostFile("/User/AddConversation", "picture", "c.jpg", Picture, ("ConvoName", name));
         Assert.Equal("/User/Conversation", owner.Path);
@@ -222,12 +222,17 @@ public class LinkChatTests
         Assert.Contains("Already Exists", owner.Page);
         owner.Post($"/User/AddMemberToConvo/{id}", ("frndEmail", "nobody" + memberEmail));
         Assert.Contains("doesnt Exist", owner.Page);
-        owner.PostFile("/User/SaveCMessageInDB", "picture", "", null, ("SenderID", "0"), ("ConvoID", id.ToString()), ("Statement", "hi " + name));
+        owner.PostFile("/User/SaveCMessageInDB", "picture", "o.jpg", new byte[] { 5 }, ("SenderID", "0"), ("ConvoID", id.ToString()), ("Statement", "hi " + name));
         Assert.Equal("/User/LoadSpecificConversation/" + id, owner.Path);
+        var first = (string)Db("SELECT \"MsgImage\" FROM \"CMessages\" WHERE \"ConvoID\" = $1 AND \"SenderID\" = $2", id, o);
         Assert.Contains(name, member.Get("/User/Conversation"));
         member.PostFile("/User/SaveCMessageInDB", "picture", "p.jpg", Picture, ("SenderID", "0"), ("ConvoID", id.ToString()), ("Statement", "pic"));
         Assert.Contains("hi " + name, member.Page);
-        Assert.Contains($"src=\"/Content/Images/CMsgPic/{id}.jpg\"", member.Page);
+        var second = (string)Db("SELECT \"MsgImage\" FROM \"CMessages\" WHERE \"ConvoID\" = $1 AND \"SenderID\" = $2", id, m);
+        Assert.Contains($"src=\"{first}\"", member.Page);
+        Assert.Contains($"src=\"{second}\"", member.Page);
+        Assert.Equal(new byte[] { 5 }, Saved(first));
+        Assert.Equal(Picture, Saved(second));
         member.Get("/User/DeleteConversationLinkFromDB/" + id);
         Assert.Equal("/User/LeaveAConversation", member.Path);
         Assert.DoesNotContain(name, member.Get("/User/Conversation"));
@@ -287,13 +292,18 @@ public class LinkChatTests
     public void RemovingAUserRemovesHisData()
     {
         var user = NewUser(out var uid, out var email);
-        NewUser(out var other, out _);
+        var member = NewUser(out var other, out var otherEmail);
         user.Get("/User/AddLinkInDB/" + other);
         user.Post("/User/SaveMessageInDB", ("ReceiverID", other.ToString()), ("Statement", "bye"));
         Post(user, uid, "last words", "Public");
         var pid = (int)Db("SELECT \"PID\" FROM \"ProfileDatas\" WHERE \"UserID\" = $1", uid);
         user.Post("/User/AddNewComment", ("PID", pid.ToString()), ("Statement", "mine"));
         user.PostFile("/User/AddConversation", "picture", "", null, ("ConvoName", "gone"));
+        var gone = (int)Db("SELECT \"ConversationID\" FROM \"Conversations\" WHERE \"OwnerID\" = $1", uid);
+        user.Post($"/User/AddMemberToConvo/{gone}", ("frndEmail", otherEmail));
+        user.PostFile("/User/SaveCMessageInDB", "picture", "", null, ("SenderID", "0"), ("ConvoID", gone.ToString()), ("Statement", "last"));
+        var kept = Browser.Unique("kept");
+        member.PostFile("/User/AddConversation", "picture", "", null, ("ConvoName", kept));
         var admin = Admin();
         Assert.Contains("/Admin/RemoveUserFromInDB/" + uid, admin.Get("/Admin/RemoveUsers"));
         admin.Get("/Admin/RemoveUserFromInDB/" + uid);
@@ -305,6 +315,8 @@ public class LinkChatTests
         {
             Assert.Equal(0L, Db($"SELECT count(*) FROM {table} = $1", uid));
         }
-        Assert.Contains("Dead conversations", admin.Get("/Admin/DeadConvoesSettle"));
+        Assert.Contains("Dead Conversations Have been Successfully Settled", admin.Get("/Admin/DeadConvoesSettle"));
+        Assert.Equal(0L, Db("SELECT (SELECT count(*) FROM \"ConvoLinks\" WHERE \"ConvoID\" = $1) + (SELECT count(*) FROM \"CMessages\" WHERE \"ConvoID\" = $1)", gone));
+        Assert.Contains(kept, member.Get("/User/Conversation"));
     }
 }

@@ -368,6 +368,15 @@ namespace FP.Controllers
 
         public ActionResult DeadConvoesSettle()
         {
+            // The ConvoLinks and CMessages of conversations that no longer exist (their owner was removed) go.
+            List<int> live = de.Conversations.ToList().Select(c => c.ConversationID).ToList();
+            List<ConvoLink> ls1 = de.ConvoLinks.ToList().Where(cl => !live.Contains(cl.ConvoID)).ToList();
+            List<CMessage> ls2 = de.CMessages.ToList().Where(cm => !live.Contains(cm.ConvoID)).ToList();
+            int settled = ls1.Select(cl => cl.ConvoID).Union(ls2.Select(cm => cm.ConvoID)).Count();
+            de.ConvoLinks.RemoveRange(ls1);
+            de.CMessages.RemoveRange(ls2);
+            de.SaveChanges();
+            ViewBag.Message = settled + " Dead Conversations Have been Successfully Settled...";
             return View();
         }
         //Finish of the DeadConvoesSettle Action Method...

@@ -573,13 +573,14 @@ namespace FP.Controllers
             if (Request.Files[0].ContentLength != 0 && !Request.Files[0].ToString().Equals(""))
             {
                 LinkChatDbEntities dbObj = new LinkChatDbEntities();
+                int cmid = 1;
                 if (dbObj.CMessages.Count() != 0)
                 {
-                    dbObj.CMessages.ToList().Last().CMID += 1;
+                    cmid = dbObj.CMessages.ToList().Last().CMID += 1;
 
                 }
 
-                Databaseurl = "/Content/Images/CMsgPic/" + ConvoID +".jpg";
+                Databaseurl = "/Content/Images/CMsgPic/" + cmid +".jpg";
                 for (int i = 0; i < Request.Files.Count; i++)
                 {
                     var file = Request.Files[i];
