@@ -4,6 +4,7 @@
 set -e
 cd "$(dirname "$0")"
 dotnet build All.slnx -nologo -v q
-xvfb-run -a dotnet test tests/EnigmaMessenger.Tests --no-build
+# -noreset: the server stays up when the export test's own program, its only client then, exits
+xvfb-run -a -s -noreset dotnet test tests/EnigmaMessenger.Tests --no-build
 ./start-sites.sh --background
 dotnet test tests/Sites.Tests --no-build
