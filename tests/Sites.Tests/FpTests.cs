@@ -42,6 +42,11 @@ public class FpTests
         Assert.Equal("/Home/Projects", user.Path);
         Assert.Contains(name, user.Get("/Account/Index"));
         Assert.Equal("User", Browser.Scalar("fp", "SELECT \"Type\" FROM \"Users\" WHERE \"Name\" = $1", name));
+        // a picture chosen with its folder (a folder upload names it "album/...") is kept in Files by its own name
+        new Browser(8080).PostFile("/Account/NewUser", "picture", "album/" + name + "b.png", Picture,
+            ("Name", name + "b"), ("Password", "secret"), ("Email", name + "@example.com"), ("Address", "Main street"));
+        Assert.True(File.Exists(Path.Combine(Browser.Root, "src/FP/Files", name + "b.png")));
+        Assert.Equal(name + "b.png", Browser.Scalar("fp", "SELECT image FROM \"Users\" WHERE \"Name\" = $1", name + "b"));
     }
 
     [Fact]
@@ -129,19 +134,29 @@ public class FpTests
         Assert.Null(Browser.Scalar("fp", "SELECT \"Id\" FROM \"Comments\" WHERE \"Id\" = $1", comment));
     }
 
-    [Fact]
-    public void LivingRoomDeletesOnlyTheUsersOwnComment()
+    [Theory]
+    [InlineData("LivingRoom", "LivingRoom", "/LivingRoom/Furniture")]
+    [InlineData("BedRoom", "BedRoom", "/Home/Index")]
+    [InlineData("BathRoom", "BathRoom", "/Home/Index")]
+    [InlineData("DiningRoom", "DinningRoom", "/Home/Index")]
+    public void ARoomDeletesOnlyTheUsersOwnComment(string room, string category, string landing)
     {
-        var image = AddImage(Admin(), "LivingRoom", "Furniture", Browser.Unique("/living") + ".jpg");
+        var image = AddImage(Admin(), category, "Furniture", Browser.Unique("/" + room) + ".jpg");
         var author = SignedUpUser(out _, out _);
         var text = Browser.Unique("mine");
-        author.Post("/LivingRoom/AddComment", ("Iid", image.ToString()), ("Comment", text));
-        Assert.Equal("/LivingRoom/Furniture", author.Path);
-        Assert.Contains(text, author.Page);
+        author.Post($"/{room}/AddComment", ("Iid", image.ToString()), ("Comment", text));
+        Assert.Equal(landing, author.Path);
+        Assert.Contains(text, author.Get($"/{room}/Furniture"));
         var comment = (int)Browser.Scalar("fp", "SELECT \"Id\" FROM \"Comments\" WHERE \"UComment\" = $1", text);
-        SignedUpUser(out _, out _).Get("/LivingRoom/Delete1/" + comment);
+        var visitor = new Browser(8080);
+        foreach (var page in new[] { "/AddComment?Iid=" + image, "/AddFavourite?Iid=" + image, "/WishList", "/Delete1/" + comment })
+        {
+            visitor.Get("/" + room + page);
+            Assert.Equal("/Account/SignIn", visitor.Path);
+        }
+        SignedUpUser(out _, out _).Get($"/{room}/Delete1/" + comment);
         Assert.NotNull(Browser.Scalar("fp", "SELECT \"Id\" FROM \"Comments\" WHERE \"Id\" = $1", comment));
-        author.Get("/LivingRoom/Delete1/" + comment);
+        author.Get($"/{room}/Delete1/" + comment);
         Assert.Null(Browser.Scalar("fp", "SELECT \"Id\" FROM \"Comments\" WHERE \"Id\" = $1", comment));
     }
 
@@ -192,6 +207,13 @@ public class FpTests
             user.Get(page);
             Assert.Equal("/Account/SignIn", user.Path);
         }
+        SignedUpUser(out var name, out var id);
+        user.Get("/Admin/Delete3/" + id);
+        Assert.Equal("/Account/SignIn", user.Path);
+        Assert.NotNull(Browser.Scalar("fp", "SELECT \"Id\" FROM \"Users\" WHERE \"Name\" = $1", name));
+        visitor.Post("/Admin/AddType1", ("Category", "BathRoom"), ("Type", "Furniture"), ("Picture", "/" + name));
+        Assert.Equal("/Account/SignIn", visitor.Path);
+        Assert.Null(Browser.Scalar("fp", "SELECT \"Id\" FROM \"Images\" WHERE \"Picture\" = $1", "/" + name));
         user.Get("/Admin/Index");
         Assert.Equal("/Admin/Index", user.Path);
         visitor.Get("/Admin/Index");

@@ -34,6 +34,7 @@ namespace fp.Controllers
             md.SaveChanges();
             return Redirect("/Admin/Index");
         }
+        [Authorize(Roles = "Admin")]
         public ActionResult AddFurniture(Furniture f)
         {
             MyDatabaseEntities1 md = new MyDatabaseEntities1();
@@ -41,6 +42,7 @@ namespace fp.Controllers
             md.SaveChanges();
             return Redirect("/Admin/Index");
         }
+        [Authorize(Roles = "Admin")]
         public ActionResult AddInterior(Interior i)
         {
             MyDatabaseEntities1 md = new MyDatabaseEntities1();
@@ -62,6 +64,7 @@ namespace fp.Controllers
             var p = md.Projects.First(it => it.Id == id);
             return View(p);
         }
+        [Authorize(Roles = "Admin")]
         public ActionResult  EditProject(Project p)
         {
             MyDatabaseEntities1 md = new MyDatabaseEntities1();
@@ -91,6 +94,7 @@ namespace fp.Controllers
         {
             return View();
         }
+        [Authorize(Roles = "Admin")]
         public ActionResult AddType1(Image p)
         {
             var myDatabase = new fp.Models.MyDatabaseEntities1();
@@ -105,6 +109,7 @@ namespace fp.Controllers
             var myDatabase = new fp.Models.MyDatabaseEntities1();
             return View(myDatabase.Images.ToList());
         }
+        [Authorize(Roles = "Admin")]
         public ActionResult Delete2(int id)
         {
             var myDatabase = new fp.Models.MyDatabaseEntities1();
@@ -113,6 +118,7 @@ namespace fp.Controllers
             myDatabase.SaveChanges();
             return RedirectToAction("ViewType");
         }
+        [Authorize(Roles = "Admin")]
         public ActionResult Delete3(int id)
         {
             var myDatabase = new fp.Models.MyDatabaseEntities1();
@@ -128,6 +134,7 @@ namespace fp.Controllers
             var p = md.Images.First(it => it.Id == id);
             return View(p);
         }
+        [Authorize(Roles = "Admin")]
         public ActionResult EditType(Image p)
         {
             MyDatabaseEntities1 md = new MyDatabaseEntities1();

@@ -20,6 +20,10 @@ namespace fp.Controllers
         }
         public ActionResult AddComment(Comment c)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
             var md = new MyDatabaseEntities1();
             int uid = (int)Session["Id"];
             string iid0 = Request["Iid"];
@@ -51,6 +55,10 @@ namespace fp.Controllers
         }
         public ActionResult AddFavourite(Favoruite f)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
             var md = new MyDatabaseEntities1();
             int uid = (int)Session["Id"];
             string iid0 = Request["Iid"];
@@ -62,11 +70,16 @@ namespace fp.Controllers
         }
         public ActionResult Delete1(int Id)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
+            int uid = (int)Session["Id"];
             var md = new MyDatabaseEntities1();
             Comment comment = null;
             try
             {
-                comment = md.Comments.First(it => it.Id == Id);
+                comment = md.Comments.First(it => it.Id == Id && it.Uid == uid);
                 md.Comments.Remove(comment);
                 md.SaveChanges();
                 return Redirect("/BathRoom/Furniture");
@@ -78,6 +91,10 @@ namespace fp.Controllers
         }
         public ActionResult WishList(Favoruite f)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
             var md = new MyDatabaseEntities1();
             int uid = (int)Session["Id"];
             ViewBag.images = md.Favoruites.Where(x => x.uid == uid).ToList();

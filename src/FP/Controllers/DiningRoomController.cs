@@ -30,6 +30,10 @@ namespace fp.Controllers
 
         public ActionResult AddComment(Comment c)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
             MyDatabaseEntities1 db = new MyDatabaseEntities1();
 
             int Id = (int)(Session["Id"]);
@@ -74,6 +78,10 @@ namespace fp.Controllers
 
         public ActionResult AddFavourite(Favoruite f)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
             MyDatabaseEntities1 db = new MyDatabaseEntities1();
             int Id = (int)(Session["Id"]);
             string ImageId = Request["Iid"];
@@ -86,12 +94,17 @@ namespace fp.Controllers
         }
         public ActionResult Delete1(int Id)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
 
+            int uid = (int)Session["Id"];
             MyDatabaseEntities1 db = new MyDatabaseEntities1();
             Comment img = null;
             try
             {
-                img = db.Comments.First(it => it.Id == Id);
+                img = db.Comments.First(it => it.Id == Id && it.Uid == uid);
                 db.Comments.Remove(img);
                 db.SaveChanges();
 
@@ -105,6 +118,10 @@ namespace fp.Controllers
         }
         public ActionResult WishList(Favoruite f)
         {
+            if (Session["Id"] == null)
+            {
+                return Redirect("/Account/SignIn");
+            }
             MyDatabaseEntities1 db = new MyDatabaseEntities1();
             int id = (int)(Session["Id"]);
             ViewBag.images = (db.Favoruites.Where(x => x.uid == id)).ToList();
