@@ -79,7 +79,7 @@ public class LinkChatTests
     {
         var author = NewUser(out var a, out _);
         var friend = NewUser(out var f, out _);
-        var stranger = NewUser(out _, out _);
+        var stranger = NewUser(out var s, out _);
         var tag = Browser.Unique("");
         Post(author, a, "public" + tag, "Public", Picture);
         Assert.Equal("/User/profile", author.Path);
@@ -105,6 +105,8 @@ public class LinkChatTests
         Assert.DoesNotContain("friends" + tag, stranger.Page);
         Assert.DoesNotContain("public" + tag, stranger.Get("/User/Index"));
         Assert.Contains("There is no such user", stranger.Get("/User/VisitSomeOnesProfile/999999"));
+        Post(stranger, a, "forged" + tag, "Public");
+        Assert.Equal(s, Db("SELECT \"UserID\" FROM \"ProfileDatas\" WHERE \"Subject\" = $1", "forged" + tag));
         friend.Get("/User/DeletePostInDB/" + pid);
         Assert.NotNull(Db("SELECT \"PID\" FROM \"ProfileDatas\" WHERE \"PID\" = $1", pid));
         author.Get("/User/DeletePostInDB/" + pid);
@@ -194,13 +196,18 @@ public class LinkChatTests
     }
 
     [Fact]
-    public void RandomChatListsOtherUsers()
+    public void RandomChatListsOtherUsersOnceAndKeepsTheirLinks()
     {
         var user = NewUser(out var uid, out _);
-        NewUser(out _, out _);
+        NewUser(out var other, out _);
+        while ((long)Db("SELECT count(*) FROM \"Users\"") < 22) NewUser(out _, out _);
+        // every user but one has had his twenty random chats
+        Db("INSERT INTO \"RandChatLinks\" (\"LinkOf\", \"LinkWith\", \"DateTime\") SELECT \"UID\", \"UID\", now() FROM \"Users\", generate_series(1, 20) WHERE \"UID\" <> $1", other);
         user.Get("/User/RandomChat");
-        Assert.Contains("/User/LoadChatWithSpecificLink/", user.Page);
-        Assert.DoesNotContain("/User/LoadChatWithSpecificLink/" + uid + "\"", user.Page);
+        Assert.Single(System.Text.RegularExpressions.Regex.Matches(user.Page, "/User/LoadChatWithSpecificLink/[0-9]+\""));
+        Assert.Contains("/User/LoadChatWithSpecificLink/" + other + "\"", user.Page);
+        foreach (var (of, with) in new[] { (uid, other), (other, uid) })
+            Assert.Equal(1L, Db("SELECT count(*) FROM \"RandChatLinks\" WHERE \"LinkOf\" = $1 AND \"LinkWith\" = $2", of, with));
     }
 
     [Fact]
@@ -226,6 +233,13 @@ public class LinkChatTests
         Assert.Equal("/User/LoadSpecificConversation/" + id, owner.Path);
         var first = (string)Db("SELECT \"MsgImage\" FROM \"CMessages\" WHERE \"ConvoID\" = $1 AND \"SenderID\" = $2", id, o);
         Assert.Contains(name, member.Get("/User/Conversation"));
+        var stranger = NewUser(out var st, out var strangerEmail);
+        Assert.DoesNotContain("hi " + name, stranger.Get("/User/LoadSpecificConversation/" + id));
+        foreach (var adder in new[] { new Browser(8081), stranger })
+        {
+            adder.Post($"/User/AddMemberToConvo/{id}", ("frndEmail", strangerEmail));
+            Assert.Equal(0L, Db("SELECT count(*) FROM \"ConvoLinks\" WHERE \"UserID\" = $1", st));
+        }
         member.PostFile("/User/SaveCMessageInDB", "picture", "p.jpg", Picture, ("SenderID", "0"), ("ConvoID", id.ToString()), ("Statement", "pic"));
         Assert.Contains("hi " + name, member.Page);
         var second = (string)Db("SELECT \"MsgImage\" FROM \"CMessages\" WHERE \"ConvoID\" = $1 AND \"SenderID\" = $2", id, m);

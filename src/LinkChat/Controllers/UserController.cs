@@ -144,12 +144,12 @@ namespace FP.Controllers
             }
             else
             {
-                while (SUsers.Count() < 20)
+                if (SUsers.Count() < 20)
                 {
                     AUsers.Reverse();
                     foreach (User u in AUsers)
                     {
-                        if (u.UID != LoggedInUser.UID)
+                        if (u.UID != LoggedInUser.UID && SUsers.Count() < 20)
                         {
                             if (dbObj.RandChatLinks.Where(r => r.LinkOf == u.UID).Count() < 20)
                             {
@@ -192,10 +192,11 @@ namespace FP.Controllers
                     r.DateTime = DateTime.Now;
                     dbObj.RandChatLinks.Add(r);
                     RandChatLink r2 = new RandChatLink();
-                    r2.LinkOf = U1;
-                    r2.LinkWith = U2;
+                    r2.LinkOf = U2;
+                    r2.LinkWith = U1;
                     r2.DateTime = r.DateTime;
                     dbObj.RandChatLinks.Add(r2);
+                    dbObj.SaveChanges();
                     return true;
                 }
             }
@@ -243,6 +244,7 @@ namespace FP.Controllers
         [HttpPost]
         public ActionResult AddPostFromFoam(string Subject,string Status, string UserID,string Privacy)
         {
+            if (Session["Email"] == null) { return Redirect("/Home/SignIn"); }
             string Databaseurl = "NO";
             if (Request.Files[0].ContentLength != 0 && !Request.Files[0].ToString().Equals(""))
             {
@@ -268,7 +270,7 @@ namespace FP.Controllers
             {
                 Status = "NO";
             }
-            if (AddPostInDB(UserID, Subject, Databaseurl, Status, Privacy))
+            if (AddPostInDB(Session["UID"].ToString(), Subject, Databaseurl, Status, Privacy))
             {
                 return Redirect("/User/profile");
             }
@@ -549,7 +551,11 @@ namespace FP.Controllers
             //saare messages
             try
             {
-               AllMessages = (dbObj.CMessages.Where(m => m.ConvoID == id)).ToList();
+               int member = (int)Session["UID"];
+               if (dbObj.ConvoLinks.Where(c => c.ConvoID == id && c.UserID == member).Count() != 0)
+               {
+                   AllMessages = (dbObj.CMessages.Where(m => m.ConvoID == id)).ToList();
+               }
             }catch(Exception e) { }
             ViewBag.MessagesList = AllMessages;
             List<Conversation> LikesConvo = new List<Conversation>();
@@ -621,7 +627,10 @@ namespace FP.Controllers
         }
         public ActionResult AddMemberToConvo(int id)
         {
+            if (Session["Email"] == null) { return Redirect("/Home/SignIn"); }
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
+            int adder = (int)Session["UID"];
+            if (dbObj.ConvoLinks.Where(c => c.ConvoID == id && c.UserID == adder).Count() == 0) { return Redirect("/User/Conversation"); }
             User u = null;
             string fndsEmail = Request["frndEmail"];
             Session["Notifiable"] = "YES";
@@ -747,11 +756,13 @@ namespace FP.Controllers
         {
             
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
+            User u = null;
             try
             {
-                User u = dbObj.Users.First(a => a.UID == id);
+                u = dbObj.Users.First(a => a.UID == id);
             }catch(Exception e) { }
             User LoggedInUser = getActiveUser();
+            if (u == null || SearchLink(LoggedInUser.UID, id)) { return Redirect("/User/AddNewLink"); }
             //agr dono taraf sy link chahiye to 2 links add krdo bas  --if one sided koi masla nhi h
             Link l1 = new Link();
             l1.LinkOf = LoggedInUser.UID;
@@ -857,7 +868,7 @@ namespace FP.Controllers
         public ActionResult SaveMessagePicInDP(string ReceiverID)
         {
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
-            int id = (++dbObj.Messages.ToList().Last().MID);
+            int id = dbObj.Messages.Count() == 0 ? 1 : (++dbObj.Messages.ToList().Last().MID);
             string Databaseurl = "/Content/Images/MessagePic/" + id.ToString() + ".jpg";
             for (int i = 0; i < Request.Files.Count; i++)
             {
