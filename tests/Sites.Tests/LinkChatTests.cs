@@ -240,6 +240,8 @@ public class LinkChatTests
             adder.Post($"/User/AddMemberToConvo/{id}", ("frndEmail", strangerEmail));
             Assert.Equal(0L, Db("SELECT count(*) FROM \"ConvoLinks\" WHERE \"UserID\" = $1", st));
         }
+        stranger.PostFile("/User/SaveCMessageInDB", "picture", "", null, ("SenderID", "0"), ("ConvoID", id.ToString()), ("Statement", "spam"));
+        Assert.Equal(0L, Db("SELECT count(*) FROM \"CMessages\" WHERE \"SenderID\" = $1", st));
         member.PostFile("/User/SaveCMessageInDB", "picture", "p.jpg", Picture, ("SenderID", "0"), ("ConvoID", id.ToString()), ("Statement", "pic"));
         Assert.Contains("hi " + name, member.Page);
         var second = (string)Db("SELECT \"MsgImage\" FROM \"CMessages\" WHERE \"ConvoID\" = $1 AND \"SenderID\" = $2", id, m);

@@ -575,6 +575,8 @@ namespace FP.Controllers
         [HttpPost]
         public ActionResult SaveCMessageInDB(string SenderID,string ConvoID, string Statement)
         {
+            int convo = int.Parse(ConvoID), member = (int)Session["UID"];
+            if (new LinkChatDbEntities().ConvoLinks.Where(c => c.ConvoID == convo && c.UserID == member).Count() == 0) { return Redirect("/User/Conversation"); }
             string Databaseurl = "NO";
             if (Request.Files[0].ContentLength != 0 && !Request.Files[0].ToString().Equals(""))
             {
