@@ -85,8 +85,8 @@ namespace fp.Controllers
                 for (int i = 0; i < Request.Files.Count; i++)
                 {
                     var file = Request.Files[i];
-                    file.SaveAs(Server.MapPath("~/Files/" + System.IO.Path.GetFileName(file.FileName)));
                     u.image = System.IO.Path.GetFileName(file.FileName);
+                    file.SaveAs(Server.MapPath("~/Files/" + u.image));
                 }
                 repo.NewUser(u);
 

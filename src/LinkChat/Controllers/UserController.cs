@@ -34,6 +34,11 @@ namespace FP.Controllers
                 return true;
             }
         }
+        private bool IsConvoMember(int ConvoID, int UserID)
+        {
+            LinkChatDbEntities dbObj = new LinkChatDbEntities();
+            return dbObj.ConvoLinks.Where(c => c.ConvoID == ConvoID && c.UserID == UserID).Count() != 0;
+        }
         public ActionResult Index()
         {
             if (Session["Email"] == null) { return Redirect("/Home/SignIn"); }
@@ -144,18 +149,15 @@ namespace FP.Controllers
             }
             else
             {
-                if (SUsers.Count() < 20)
+                AUsers.Reverse();
+                foreach (User u in AUsers)
                 {
-                    AUsers.Reverse();
-                    foreach (User u in AUsers)
+                    if (u.UID != LoggedInUser.UID && SUsers.Count() < 20)
                     {
-                        if (u.UID != LoggedInUser.UID && SUsers.Count() < 20)
+                        if (dbObj.RandChatLinks.Where(r => r.LinkOf == u.UID).Count() < 20)
                         {
-                            if (dbObj.RandChatLinks.Where(r => r.LinkOf == u.UID).Count() < 20)
-                            {
-                                SUsers.Add(u);
-                                AddInDbRandChatLinks(u.UID, LoggedInUser.UID);
-                            }
+                            SUsers.Add(u);
+                            AddInDbRandChatLinks(u.UID, LoggedInUser.UID);
                         }
                     }
                 }
@@ -551,8 +553,7 @@ namespace FP.Controllers
             //saare messages
             try
             {
-               int member = (int)Session["UID"];
-               if (dbObj.ConvoLinks.Where(c => c.ConvoID == id && c.UserID == member).Count() != 0)
+               if (IsConvoMember(id, (int)Session["UID"]))
                {
                    AllMessages = (dbObj.CMessages.Where(m => m.ConvoID == id)).ToList();
                }
@@ -575,8 +576,7 @@ namespace FP.Controllers
         [HttpPost]
         public ActionResult SaveCMessageInDB(string SenderID,string ConvoID, string Statement)
         {
-            int convo = int.Parse(ConvoID), member = (int)Session["UID"];
-            if (new LinkChatDbEntities().ConvoLinks.Where(c => c.ConvoID == convo && c.UserID == member).Count() == 0) { return Redirect("/User/Conversation"); }
+            if (!IsConvoMember(int.Parse(ConvoID), (int)Session["UID"])) { return Redirect("/User/Conversation"); }
             string Databaseurl = "NO";
             if (Request.Files[0].ContentLength != 0 && !Request.Files[0].ToString().Equals(""))
             {
@@ -631,8 +631,7 @@ namespace FP.Controllers
         {
             if (Session["Email"] == null) { return Redirect("/Home/SignIn"); }
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
-            int adder = (int)Session["UID"];
-            if (dbObj.ConvoLinks.Where(c => c.ConvoID == id && c.UserID == adder).Count() == 0) { return Redirect("/User/Conversation"); }
+            if (!IsConvoMember(id, (int)Session["UID"])) { return Redirect("/User/Conversation"); }
             User u = null;
             string fndsEmail = Request["frndEmail"];
             Session["Notifiable"] = "YES";
