@@ -63,8 +63,7 @@ namespace fp.Controllers
 
             try
             {
-                var user = new User();
-                user = myDatabase.Users.First(x => x.Name == name);
+                var user = myDatabase.Users.First(x => x.Name == name);
                 return Json(true, JsonRequestBehavior.AllowGet);
             }
             catch

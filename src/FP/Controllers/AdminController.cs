@@ -85,7 +85,6 @@ namespace fp.Controllers
         }
         public ActionResult Search(Project p)
         {
-            var myDatabase = new fp.Models.MyDatabaseEntities1();
             return View(p);
         }
         [Authorize(Roles = "Admin")]
@@ -122,8 +121,7 @@ namespace fp.Controllers
         public ActionResult Delete3(int id)
         {
             var myDatabase = new fp.Models.MyDatabaseEntities1();
-            User user = new User();
-            user = myDatabase.Users.First(it => it.Id == id);
+            User user = myDatabase.Users.First(it => it.Id == id);
             myDatabase.Users.Remove(user);
             myDatabase.SaveChanges();
             return RedirectToAction("DeleteUser");

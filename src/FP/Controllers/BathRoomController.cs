@@ -26,9 +26,9 @@ namespace fp.Controllers
             }
             var md = new MyDatabaseEntities1();
             int uid = (int)Session["Id"];
-            string iid0 = Request["Iid"];
+            string iid = Request["Iid"];
             string comm = Request["Comment"];
-            c.Iid = int.Parse(iid0);
+            c.Iid = int.Parse(iid);
             c.Uid = uid;
             c.UComment = comm;
             md.Comments.Add(c);
@@ -37,9 +37,6 @@ namespace fp.Controllers
         }
         public ActionResult CommentsView()
         {
-            var md = new MyDatabaseEntities1();
-
-
             return Redirect("/Project/Comments");
         }
 
@@ -61,8 +58,8 @@ namespace fp.Controllers
             }
             var md = new MyDatabaseEntities1();
             int uid = (int)Session["Id"];
-            string iid0 = Request["Iid"];
-            f.iid = int.Parse(iid0);
+            string iid = Request["Iid"];
+            f.iid = int.Parse(iid);
             f.uid = uid;
             md.Favoruites.Add(f);
             md.SaveChanges();

@@ -84,8 +84,6 @@ namespace fp.Controllers
         }
         public ActionResult CommentsView()
         {
-            MyDatabaseEntities1 db = new MyDatabaseEntities1();
-           
             return Redirect("/Project/Comments");
         }
         public ActionResult WishList(Favoruite f)
