@@ -242,7 +242,7 @@ namespace FP.Controllers
                 List<Link> ls1 = new List<Link>();
                 List<Message> ls2 = new List<Message>();
                 List<ConvoLink> ls3 = new List<ConvoLink>();
-                List<Commenta> ls4 = new List<Models.Commenta>();
+                List<Commenta> ls4 = new List<Commenta>();
                 List<ProfileData> ls5 = new List<ProfileData>();
                 List<RandChatLink> ls6 = new List<RandChatLink>();
                 List<Conversation> ls7 = new List<Conversation>();

@@ -225,23 +225,23 @@ namespace FP.Controllers
         public ActionResult Conversation() {
             if (Session["Email"] == null) { return Redirect("/Home/SignIn"); }
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
-            List<Conversation> LikesConvo = new List<Conversation>();
+            List<Conversation> LinkedConvos = new List<Conversation>();
             if (dbObj.Conversations.Count() != 0)
             {
                 try
                 {
-                    int ouserID = (int)Session["UID"];
-                    List<ConvoLink> AllConvoLinks = dbObj.ConvoLinks.Where(c => c.UserID == ouserID).ToList();
+                    int userID = (int)Session["UID"];
+                    List<ConvoLink> AllConvoLinks = dbObj.ConvoLinks.Where(c => c.UserID == userID).ToList();
                     foreach (ConvoLink l in AllConvoLinks)
                     {
                         Conversation C = dbObj.Conversations.First(k => k.ConversationID == l.ConvoID);
-                        LikesConvo.Add(C);
+                        LinkedConvos.Add(C);
                     }
                 }catch(Exception ex) { }
             }
 
 
-            return View(LikesConvo);
+            return View(LinkedConvos);
         }
         [HttpPost]
         public ActionResult AddPostFromFoam(string Subject,string Status, string UserID,string Privacy)
@@ -304,20 +304,19 @@ namespace FP.Controllers
             if (Session["Email"] == null) { return Redirect("/Home/SignIn"); }
 
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
-            int userid = (int)Session["UID"];
             User LoggedInUser = getActiveUser();
-            List<ProfileData> th = new List<ProfileData>();
+            List<ProfileData> UserPosts = new List<ProfileData>();
             try
             {
-                var adb = dbObj.ProfileDatas.Where(l => l.UserID == LoggedInUser.UID);
-                foreach (ProfileData s in adb)
+                var dbResults = dbObj.ProfileDatas.Where(l => l.UserID == LoggedInUser.UID);
+                foreach (ProfileData s in dbResults)
                 {
-                    th.Add(s);
+                    UserPosts.Add(s);
                 }
             }
             catch (Exception ex) { }
-            th.Reverse();
-            ViewBag.POSTS = th;
+            UserPosts.Reverse();
+            ViewBag.POSTS = UserPosts;
             return View(LoggedInUser);
         }
         public ActionResult ViewLinks()
@@ -559,7 +558,7 @@ namespace FP.Controllers
                }
             }catch(Exception e) { }
             ViewBag.MessagesList = AllMessages;
-            List<Conversation> LikesConvo = new List<Conversation>();
+            List<Conversation> LinkedConvos = new List<Conversation>();
             try
             {
                 int userID = (int)Session["UID"];
@@ -567,11 +566,11 @@ namespace FP.Controllers
                 foreach (ConvoLink l in AllConvoLinks)
                 {
                     Conversation C = dbObj.Conversations.First(k => k.ConversationID == l.ConvoID);
-                    LikesConvo.Add(C);
+                    LinkedConvos.Add(C);
                 }
             }
             catch (Exception ex) { }
-            return View(LikesConvo);
+            return View(LinkedConvos);
         }
         [HttpPost]
         public ActionResult SaveCMessageInDB(string SenderID,string ConvoID, string Statement)
@@ -935,7 +934,7 @@ namespace FP.Controllers
 
         public ActionResult LeaveAConversation() {
             LinkChatDbEntities dbObj = new LinkChatDbEntities();
-            List<Conversation> LikesConvo = new List<Conversation>();
+            List<Conversation> LinkedConvos = new List<Conversation>();
             if (dbObj.Conversations.Count() != 0)
             {
                
@@ -946,14 +945,14 @@ namespace FP.Controllers
                     foreach (ConvoLink l in AllConvoLinks)
                     {
                         Conversation C = dbObj.Conversations.First(k => k.ConversationID == l.ConvoID);
-                        LikesConvo.Add(C);
+                        LinkedConvos.Add(C);
                     }
                 }
                 catch (Exception ex) { }
             }
 
 
-            return View(LikesConvo);
+            return View(LinkedConvos);
         }
         public ActionResult DeleteConversationLinkFromDB(int id)
         {
