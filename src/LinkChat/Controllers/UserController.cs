@@ -133,32 +133,18 @@ namespace FP.Controllers
                 }
 
             }
-            if (AUsers.Count() > 0 && AUsers.Count() < 20)
-            {
-                foreach (User u in AUsers)
-                {
-                    if (u.UID!= LoggedInUser.UID)
-                    {
-                        if (dbObj.RandChatLinks.Where(r => r.LinkOf == u.UID).Count() < 20)
-                        {
-                            SUsers.Add(u);
-                            AddInDbRandChatLinks(u.UID, LoggedInUser.UID);
-                        }
-                    }
-                }
-            }
-            else
+            if (AUsers.Count() >= 20)
             {
                 AUsers.Reverse();
-                foreach (User u in AUsers)
+            }
+            foreach (User u in AUsers)
+            {
+                if (u.UID != LoggedInUser.UID && SUsers.Count() < 20)
                 {
-                    if (u.UID != LoggedInUser.UID && SUsers.Count() < 20)
+                    if (dbObj.RandChatLinks.Where(r => r.LinkOf == u.UID).Count() < 20)
                     {
-                        if (dbObj.RandChatLinks.Where(r => r.LinkOf == u.UID).Count() < 20)
-                        {
-                            SUsers.Add(u);
-                            AddInDbRandChatLinks(u.UID, LoggedInUser.UID);
-                        }
+                        SUsers.Add(u);
+                        AddInDbRandChatLinks(u.UID, LoggedInUser.UID);
                     }
                 }
             }
